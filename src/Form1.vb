@@ -20,7 +20,7 @@ Public Class Form1
                 If 文件路径名 = "" Then
                     CADVBA = CreateObject("AutoCAD.application.16")
                 Else
-                    CADVBA = Shell(文件路径名, 3, False)
+                    CADVBA = Shell(文件路径名, AppWinStyle.MaximizedFocus, False)
                 End If
             Catch
                 Me.Close()
