@@ -48,7 +48,7 @@ Public Class Form1
 
             ' Index 0 holds this program's own path; drawing files start at 1.
             For i = 1 To UBound(myArg)
-                文件路径名 = myArg(i).ToString
+                文件路径名 = myArg(i)
                 CADVBA.Documents.open(文件路径名)
                 CADVBA.visible = True
             Next
